@@ -1,0 +1,154 @@
+#Region "ClsPdfDocumentInformation class (read/write document information dictionary)"
+''' <summary>
+''' Wraps the document information dictionary. Every public setter stores its value and marks the
+''' dictionary modified so the change is written out.
+''' </summary>
+Public Class ClsPdfDocumentInformation
+
+    Inherits clsPdfDictionnary
+
+    Friend Sub New(ByVal dict As Hashtable)
+        MyBase.New(dict)
+    End Sub
+
+    ''' <summary>
+    ''' Starts with no entries.
+    ''' </summary>
+    Friend Sub New()
+    End Sub
+
+    'The date and time the document was most recently modified, in human-readable form
+    'Read only
+    Public ReadOnly Property GetModificationDate() As String
+        Get
+            Dim buffer As String
+            buffer = ModificationDate
+            Modified()
+            Return buffer
+        End Get
+    End Property
+
+    'The date and time the document was most recently modified, in human-readable form
+    'Write only
+    Public WriteOnly Property SetModificationDate() As Date
+        Set(ByVal Value As Date)
+            ' The Date is first turned into a PDF date string by util.CreatePdfDate and is kept
+            ' only in that string form.
+            ModificationDate = util.CreatePdfDate(Value)
+            Modified()
+        End Set
+    End Property
+
+    'The date and time the document was originally created, in human-readable form
+    'Read only
+    Public ReadOnly Property CreationDate() As String
+        Get
+            Dim buffer As String
+            ' Read through GetDate rather than GetString, like ModDate. There is no setter, so the
+            ' creation date is never changed here.
+            buffer = GetDate("CreationDate")
+            Return buffer
+        End Get
+    End Property
+
+    'The name of the application that produced the document
+    'Read/write
+    Public Property Producer() As String
+        Get
+            Dim buffer As String
+            buffer = GetString("Producer")
+            Return buffer
+        End Get
+        Set(ByVal Value As String)
+            ' Stored as a literal string object and flagged as modified. Creator, Keywords,
+            ' Subject, Title and Author follow the same pattern.
+            Add("Producer", util.CreateLiteralStringObject(Value), True)
+            Modified()
+        End Set
+    End Property
+
+    'The name of the application that created the original document
+    'Read/write
+    Public Property Creator() As String
+        Get
+            Dim buffer As String
+            buffer = GetString("Creator")
+            Return buffer
+        End Get
+        Set(ByVal Value As String)
+            Add("Creator", util.CreateLiteralStringObject(Value), True)
+            Modified()
+        End Set
+    End Property
+
+    'Keywords associated with the document
+    'Read/write
+    Public Property Keywords() As String
+        Get
+            Dim buffer As String
+            buffer = GetString("Keywords")
+            Return buffer
+        End Get
+        Set(ByVal Value As String)
+            Add("Keywords", util.CreateLiteralStringObject(Value), True)
+            Modified()
+        End Set
+    End Property
+
+    'The subject of the document
+    'Read/write
+    Public Property Subject() As String
+        Get
+            Dim buffer As String
+            buffer = GetString("Subject")
+            Return buffer
+        End Get
+        Set(ByVal Value As String)
+            Add("Subject", util.CreateLiteralStringObject(Value), True)
+            Modified()
+        End Set
+    End Property
+
+    'The document’s title
+    'Read/write
+    Public Property Title() As String
+        Get
+            Dim buffer As String
+            buffer = GetString("Title")
+            Return buffer
+        End Get
+        Set(ByVal Value As String)
+            Add("Title", util.CreateLiteralStringObject(Value), True)
+            Modified()
+        End Set
+    End Property
+
+    'The name of the person who created the document
+    'Read/write
+    Public Property Author() As String
+        Get
+            Dim buffer As String
+            buffer = GetString("Author")
+            Return buffer
+        End Get
+        Set(ByVal Value As String)
+            Add("Author", util.CreateLiteralStringObject(Value), True)
+            Modified()
+        End Set
+    End Property
+
+    'The date and time the document was most recently modified, in human-readable form
+    Friend Property ModificationDate() As String
+        Get
+            Dim buffer As String
+            buffer = GetDate("ModDate")
+            Return buffer
+        End Get
+        Set(ByVal Value As String)
+            ' Unlike the public setters this one does not call Modified. SetModificationDate does
+            ' that after storing.
+            Add("ModDate", util.CreateLiteralStringObject(Value), True)
+        End Set
+    End Property
+End Class
+#End Region
