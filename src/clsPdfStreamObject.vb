@@ -40,7 +40,7 @@ Friend Class clsPdfStreamObject
 
     Public Sub SetStreamLength()
         ' Counts only the bytes present at call time, so call it after the last AddValue.
-        _dictionnary.Add("Length", util.CreateNumericObject(_streamObject.Count), True)
+        _dictionnary.Add("Length", util.CreateNumericObject(_streamObject.Value.Length), True)
     End Sub
 
     Public Sub AddValue(ByVal b As Byte)
