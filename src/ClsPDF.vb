@@ -355,6 +355,13 @@ Public Class ClsPDF
         End If
         _documentInformation.SetModificationDate = Now
 
+        'sans objet Info dans le fichier, on lui donne un nouveau numero et le trailer le reference
+        If _documentInformation.ObjectNumber = -1 Then
+            _documentInformation.ObjectNumber = _pdfWriter.AllocateObjectNumber
+            _documentInformation.GenerationNumber = 0
+            _trailerDictionnary.Add("Info", CreateIndirectReferenceObject(_documentInformation.ObjectNumber, 0), True)
+        End If
+
         'on ecrit le document information
         _pdfWriter.Write(_documentInformation)
 
