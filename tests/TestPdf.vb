@@ -43,7 +43,7 @@ Friend Module TestPdf
             "<< /Type /Pages /Parent 2 0 R /Kids [4 0 R] /Count 1 >>",
             "<< /Type /Page /Parent 3 0 R /Contents 6 0 R /Resources << /ProcSet [/PDF] >> /Annots [8 0 R] >>",
             "<< /Type /Page /Parent 2 0 R /Rotate 180 /UserUnit 2 /MediaBox [0 0 300 400] >>",
-            "<< /Length 9 >>" & vbLf & "stream" & vbLf & "0 0 m S Q" & vbLf & "endstream",
+            "<< /Length 9 >>" & vbLf & "stream" & vbLf & "q 0 0 m Q" & vbLf & "endstream",
             "<< /Title (Report \(draft\)) /Author (Ann) /Subject (Tests) /Keywords (pdf vb) /Creator (Writer) /Producer (Maker) /CreationDate (D:20200102030405) >>",
             "<< /Type /Annot /Subtype /Text /Rect [10 10 20 20] /Contents (Old) >>")
     End Function
