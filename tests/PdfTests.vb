@@ -12,6 +12,14 @@ Public Class PdfTests
         Return path
     End Function
 
+    Private Shared Function SavedBitmap(format As ImageFormat) As String
+        Dim path = IO.Path.GetTempFileName()
+        Using bitmap As New Bitmap(200, 100)
+            bitmap.Save(path, format)
+        End Using
+        Return path
+    End Function
+
     Private Shared Function Fails(action As Action) As String
         Return Assert.ThrowsAny(Of Exception)(action).Message
     End Function
@@ -137,17 +145,14 @@ Public Class PdfTests
 
     <Fact>
     Public Sub AddsAJpegImage()
-        Dim jpeg = IO.Path.GetTempFileName()
-        Using bitmap As New Bitmap(200, 100)
-            bitmap.Save(jpeg, ImageFormat.Jpeg)
-        End Using
+        Dim jpeg = SavedBitmap(ImageFormat.Jpeg)
         Dim image As New ClsImage(jpeg)
-        Assert.Equal(200L, image.Width)
 
         Dim pdf As New ClsPDF(Sample())
         pdf(1).AddImage(image, 50, 60, 50, 50)
         Dim path = Saved(pdf)
         Dim text = File.ReadAllText(path, Latin1)
+        Assert.Contains($" q 100 0 0 50 50 60 cm /{image.Name} Do Q ", text)
         pdf = New ClsPDF(path)
         Dim resources = pdf(1).Item("Resources").GetPdfDictionnary
         Assert.True(resources.Item("XObject").GetPdfDictionnary.ContainsKey(image.Name))
@@ -168,10 +173,7 @@ Public Class PdfTests
 
     <Fact>
     Public Sub RefusesImagesThatAreNotJpeg()
-        Dim png = IO.Path.GetTempFileName()
-        Using bitmap As New Bitmap(10, 10)
-            bitmap.Save(png, ImageFormat.Png)
-        End Using
+        Dim png = SavedBitmap(ImageFormat.Png)
         Dim image As ClsImage
         Assert.Equal("Image format not supported", Fails(Sub() image = New ClsImage(png)))
         Assert.Equal("Invalid image file or file does not exist", Fails(Sub() image = New ClsImage(png & ".missing")))
