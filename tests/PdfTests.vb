@@ -135,8 +135,8 @@ Public Class PdfTests
         pdf = New ClsPDF(Saved(pdf))
         Dim annots = pdf(1).Item("Annots").GetArray
         Assert.Equal(2, annots.Count)
-        Assert.Equal("Old", Resolve(pdf, annots(0)).GetString("Contents"))
-        Dim added = Resolve(pdf, annots(1))
+        Assert.Equal("Old", GetPdfDictionnaryFromDirectOrIndirectReference(annots(0), pdf).GetString("Contents"))
+        Dim added = GetPdfDictionnaryFromDirectOrIndirectReference(annots(1), pdf)
         Assert.Equal("Look here", added.GetString("Contents"))
         Assert.Equal("Text", added.GetString("Subtype"))
         Dim rect = added.GetRectangle("Rect")

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text
 
 ''' <summary>
-''' Writes small PDF files with a classic cross-reference table, and reads back what was saved.
+''' Writes small PDF files with a classic cross-reference table.
 ''' </summary>
 Friend Module TestPdf
     Friend ReadOnly Latin1 As Encoding = Encoding.GetEncoding(28591)
@@ -46,14 +46,5 @@ Friend Module TestPdf
             "<< /Length 9 >>" & vbLf & "stream" & vbLf & "q 0 0 m Q" & vbLf & "endstream",
             "<< /Title (Report \(draft\)) /Author (Ann) /Subject (Tests) /Keywords (pdf vb) /Creator (Writer) /Producer (Maker) /CreationDate (D:20200102030405) >>",
             "<< /Type /Annot /Subtype /Text /Rect [10 10 20 20] /Contents (Old) >>")
-    End Function
-
-    ''' <summary>
-    ''' The dictionary of the object that a reference points at, read through the reopened file.
-    ''' </summary>
-    Friend Function Resolve(pdf As ClsPDF, reference As clsPdfBaseObject) As clsPdfDictionnary
-        Dim obj = pdf.GetPdfObjectFromIndirectReferenceObject(reference)
-        obj.ParseChildObjects()
-        Return obj.Child(0).GetPdfDictionnary
     End Function
 End Module
