@@ -258,7 +258,7 @@ Friend Class clsPDFBaseReader
     Dim i As Integer
 
     i = 1
-    Dim previousPosition As Long = _readerPosition
+    Dim previousPosition As Long = ReaderPosition
 
     b = GetByte()
     Do Until Eof
@@ -273,7 +273,7 @@ Friend Class clsPDFBaseReader
       b = GetByte()
     Loop
     If Not bFound Then
-      _readerPosition = previousPosition
+      ReaderPosition = previousPosition
     End If
     Return bFound
   End Function
@@ -292,8 +292,8 @@ Friend Class clsPDFBaseReader
     i = 0
     b = GetByte()
     Do Until Eof
-      ' A partial keyword match rewinds and copies those bytes into the value. Matching then
-      ' starts again from the first keyword byte.
+      ' A partial keyword match rewinds and copies the matched bytes into the value. Matching then
+      ' starts again from the first keyword byte, at the byte that broke the match.
       If b = _endobj(i) Then
         l = ReaderPosition
         b = GetByte()
@@ -305,9 +305,8 @@ Friend Class clsPDFBaseReader
           If i = _endobj.Length Then Exit Sub
         Loop
 
-        Dim nextFilePos As Long = ReaderPosition
         ReaderPosition = l - 1
-        Do Until ReaderPosition > nextFilePos
+        Do Until ReaderPosition >= l - 1 + i
           b = GetByte()
           pdfObject.AddValue(b)
         Loop
@@ -441,15 +440,19 @@ Friend Class clsPDFBaseReader
   End Sub
 
   ''' <summary>
-  ''' Stores the raw bytes up to the first ']', which GetArray parses later. The ']' is consumed and
-  ''' not stored.
+  ''' Stores the raw bytes up to the matching ']', which GetArray parses later. Nested arrays stay
+  ''' inside this value with their brackets. The outer ']' is consumed and not stored.
   ''' </summary>
   Private Sub GetArrayObject(ByRef pdfObject As clsPdfBaseObject)
     Dim b As Byte
+    Dim subValueLevel As Integer = 1
 
     pdfObject.Type = def.PdfObjectTypes.ArrayObject
     b = GetByte()
-    Do Until Eof OrElse b = Asc("]")
+    Do Until Eof
+      If b = Asc("[") Then subValueLevel += 1
+      If b = Asc("]") Then subValueLevel -= 1
+      If subValueLevel = 0 Then Exit Do
       pdfObject.AddValue(b)
       b = GetByte()
     Loop
@@ -474,8 +477,8 @@ Friend Class clsPDFBaseReader
   End Sub
 
   ''' <summary>
-  ''' Balanced parentheses are counted so that inner pairs stay in the value. The outer pair is not
-  ''' stored.
+  ''' Balanced parentheses are counted so that inner pairs stay in the value. An escaped one, as
+  ''' in "\)", is not counted. The outer pair is not stored.
   ''' </summary>
   Private Sub GetLiteralString(ByRef pdfObject As clsPdfBaseObject)
     Dim b As Byte
@@ -493,6 +496,9 @@ Friend Class clsPDFBaseReader
         If subValueLevel > 0 Then
           pdfObject.AddValue(b)
         End If
+      ElseIf b = Asc("\") Then
+        pdfObject.AddValue(b)
+        pdfObject.AddValue(GetByte())
       Else
         pdfObject.AddValue(b)
       End If
@@ -519,13 +525,14 @@ Friend Class clsPDFBaseReader
   End Function
 
   ''' <summary>
-  ''' Reads one byte, then steps back by one in the current direction.
+  ''' Reads one byte, then steps back by one in the current direction. At the end of the input
+  ''' nothing was read, so the position stays and Eof stays set.
   ''' </summary>
   Private Function PeekByte() As Byte
     Select Case Orientation
       Case def.ReadOrientations.Forward
         PeekByte = GetByte()
-        ReaderPosition = ReaderPosition - 1
+        If Not Eof Then ReaderPosition = ReaderPosition - 1
       Case def.ReadOrientations.Backward
         PeekByte = GetByte()
         ReaderPosition = ReaderPosition + 1

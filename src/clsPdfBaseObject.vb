@@ -243,7 +243,7 @@ Friend Class clsPdfBaseObject
           End If
           sKey = o.GetString
           o = r.GetObject
-          If o.Type = def.PdfObjectTypes.UnknownObject Then Exit Do
+          If IsNothing(o) OrElse o.Type = def.PdfObjectTypes.UnknownObject Then Exit Do
           d.Add(sKey, o)
         Loop
       End If
@@ -308,6 +308,8 @@ Friend Class clsPdfBaseObject
         AddValue("/")
       ElseIf obj.Type = def.PdfObjectTypes.ArrayObject Then
         AddValue("[")
+      ElseIf obj.Type = def.PdfObjectTypes.StringObject Then
+        AddValue(If(obj.SubType = def.PdfObjectSubTypes.HexadecimalStringObject, "<", "("))
       End If
 
       For Each b In obj.Value
@@ -320,6 +322,8 @@ Friend Class clsPdfBaseObject
         AddValue(">>")
       ElseIf obj.Type = def.PdfObjectTypes.ArrayObject Then
         AddValue("]")
+      ElseIf obj.Type = def.PdfObjectTypes.StringObject Then
+        AddValue(If(obj.SubType = def.PdfObjectSubTypes.HexadecimalStringObject, ">", ")"))
       End If
     End If
   End Sub
@@ -451,8 +455,8 @@ Friend Class clsPdfBaseObject
   End Sub
 
   ''' <summary>
-  ''' The first pass decodes octal escapes of one to three digits, e.g. "\101" gives "A". Named
-  ''' escapes are resolved afterwards by Replace.
+  ''' Escapes are decoded in one pass from left to right: octal escapes of one to three digits,
+  ''' e.g. "\101" gives "A", and named escapes, e.g. "\n" gives a line feed.
   ''' </summary>
   Private Function LiteralStringValue() As String
     Dim i, j As Integer
@@ -464,22 +468,35 @@ Friend Class clsPdfBaseObject
     For i = 0 To str.Length - 1
       If str.Chars(i) = "\"c Then
         sNum = ""
-        For j = i + 1 To str.Length - 1
-          ' A doubled backslash is copied as-is and skipped, so the second backslash is not taken
-          ' as the start of an escape.
-          If str.Chars(j) = "\"c And j = i + 1 Then
-            s = s & "\\"
+        ' j may reach str.Length, so an octal escape that ends the string is decoded too.
+        For j = i + 1 To str.Length
+          ' A doubled backslash gives one backslash and is skipped, so the second backslash is not
+          ' taken as the start of an escape.
+          If j = i + 1 AndAlso j < str.Length AndAlso str.Chars(j) = "\"c Then
+            s = s & "\"
             i += 1
             Exit For
-          ElseIf Not Char.IsNumber(str.Chars(j)) Then
+          ElseIf j = str.Length OrElse sNum.Length = 3 OrElse Not Char.IsNumber(str.Chars(j)) Then
             If sNum.Length > 0 And sNum.Length <= 3 Then
               num = Convert.ToInt32(sNum, 8)
               s = s & Convert.ToChar(num)
-              ' Moves back to the first non-digit, so the loop step goes on from there.
+              ' Moves back to the first character after the digits, so the loop step goes on from
+              ' there.
               i = j - 1
               Exit For
+            ElseIf j < str.Length AndAlso "nrtbf()".IndexOf(str.Chars(j)) >= 0 Then
+              Select Case str.Chars(j)
+                Case "n"c : s = s & ControlChars.Lf
+                Case "r"c : s = s & ControlChars.Cr
+                Case "t"c : s = s & ControlChars.Tab
+                Case "b"c : s = s & ControlChars.Back
+                Case "f"c : s = s & ControlChars.FormFeed
+                Case Else : s = s & str.Chars(j)
+              End Select
+              i = j
+              Exit For
             Else
-              ' A backslash before a non-digit is kept for the Replace pass below.
+              ' A backslash before any other character is kept.
               s = s & str.Chars(i)
               Exit For
             End If
@@ -493,14 +510,6 @@ Friend Class clsPdfBaseObject
     Next
 
     str = s
-    str = str.Replace("\n", ControlChars.Lf)
-    str = str.Replace("\r", ControlChars.Cr)
-    str = str.Replace("\t", ControlChars.Tab)
-    str = str.Replace("\b", ControlChars.Back)
-    str = str.Replace("\f", ControlChars.FormFeed)
-    str = str.Replace("\(", "(")
-    str = str.Replace("\)", ")")
-    str = str.Replace("\\", "\")
 
     LiteralStringValue = str
   End Function

@@ -56,16 +56,24 @@ Public Class PdfTests
         Assert.Equal("Maker", info.Producer)
         Dim created As New Date(2020, 1, 2, 3, 4, 5)
         Assert.Equal(created.ToLongDateString & " : " & created.ToLongTimeString, info.CreationDate)
+
+        ' Escapes, and an unclosed dictionary whose last key has no value.
+        info = New ClsPDF(Build("/Root 1 0 R /Info 4 0 R", Catalog, OnePageTree, OnePage,
+            "<< /Title (C:\\new\\file) /Author (Zo\351) /Subject (\3511) /Keywords")).DocumentInformation
+        Assert.Equal("C:\new\file", info.Title)
+        Assert.Equal("Zoé", info.Author)
+        Assert.Equal("é1", info.Subject)
+        Assert.Equal("", info.Keywords)
     End Sub
 
     <Fact>
     Public Sub SavesTheDocumentInformationElsewhereAndInPlace()
         Dim pdf As New ClsPDF(Sample())
-        pdf.DocumentInformation.Title = "New (title)"
+        pdf.DocumentInformation.Title = "New (title) :)"
         pdf.DocumentInformation.Author = "Bob"
         Dim other = Saved(pdf)
         Dim reopened As New ClsPDF(other)
-        Assert.Equal("New (title)", reopened.DocumentInformation.Title)
+        Assert.Equal("New (title) :)", reopened.DocumentInformation.Title)
         Assert.Equal("Bob", reopened.DocumentInformation.Author)
         Assert.Equal("Maker", reopened.DocumentInformation.Producer)
         Assert.NotEqual("", reopened.DocumentInformation.GetModificationDate)
@@ -100,6 +108,21 @@ Public Class PdfTests
         Assert.Equal(PageRotationTypes.Rotation_180, pdf(2).Rotation)
         Assert.Equal(1.0, pdf(1).UserUnit)
         Assert.Equal(2.0, pdf(2).UserUnit)
+
+        pdf = New ClsPDF(Build("/Root 1 0 R", Catalog, OnePageTree,
+            "<< /Type /Page /Parent 2 0 R /Annots [<< /Subtype /Link /Border [0 0 1 [3 2]] >>] /MediaBox [0 0 300 400] >>"))
+        Assert.Equal(300.0, pdf(1).Width)
+    End Sub
+
+    <Fact>
+    Public Sub ReadsObjectsFromAFile()
+        Dim reader As New clsPDFBaseReader(New BinaryReader(New MemoryStream(Latin1.GetBytes(
+            "1 0 obj" & vbLf & "true" & vbLf & "endobj" & vbLf & "stream" & vbLf & "a e b" & vbLf & "endstream"))))
+        Dim first = reader.GetObject
+        first.ParseChildObjects()
+        Assert.Equal(1, first.ChildsCount)
+        Assert.Equal(PdfObjectTypes.BooleanObject, first.Child(0).Type)
+        Assert.Equal(vbLf & "a e b" & vbLf, Latin1.GetString(reader.GetObject.Value))
     End Sub
 
     <Fact>
@@ -156,6 +179,8 @@ Public Class PdfTests
         pdf = New ClsPDF(path)
         Dim resources = pdf(1).Item("Resources").GetPdfDictionnary
         Assert.True(resources.Item("XObject").GetPdfDictionnary.ContainsKey(image.Name))
+        Assert.Equal("Main", resources.GetString("Name"))
+        Assert.Equal("A", resources.GetString("Tag"))
         Dim contents = pdf(1).Item("Contents").GetArray
         Assert.Equal(2, contents.Count)
         Assert.Equal(6L, contents(0).ObjectNumber)
