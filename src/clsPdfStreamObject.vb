@@ -31,10 +31,13 @@ Friend Class clsPdfStreamObject
         End Get
         Set(ByVal Value As def.PdfFilters)
             Dim s As String
-            ' NoFilter and unlisted values map to an empty name, which is still written as the
-            ' Filter entry.
+            ' NoFilter and unlisted values map to an empty name, which removes the Filter entry.
             s = FilterTypeToString(Value)
-            _dictionnary.Add("Filter", util.CreateNameObject(s), True)
+            If s = "" Then
+                _dictionnary.Remove("Filter")
+            Else
+                _dictionnary.Add("Filter", util.CreateNameObject(s), True)
+            End If
         End Set
     End Property
 
@@ -55,7 +58,7 @@ Friend Class clsPdfStreamObject
         Select Case type
             Case def.PdfFilters.ASCII85Decode : Return "ASCII85Decode"
             Case def.PdfFilters.ASCIIHexDecode : Return "ASCIIHexDecode"
-            Case def.PdfFilters.CCITTFAXDecode : Return "CCITTFAXDecode"
+            Case def.PdfFilters.CCITTFAXDecode : Return "CCITTFaxDecode"
             Case def.PdfFilters.DCTDecode : Return "DCTDecode"
             Case def.PdfFilters.JBIG2Decode : Return "JBIG2Decode"
             Case def.PdfFilters.JPXDecode : Return "JPXDecode"
@@ -69,7 +72,7 @@ Friend Class clsPdfStreamObject
         Select Case type
             Case "ASCII85Decode" : Return def.PdfFilters.ASCII85Decode
             Case "ASCIIHexDecode" : Return def.PdfFilters.ASCIIHexDecode
-            Case "CCITTFAXDecode" : Return def.PdfFilters.CCITTFAXDecode
+            Case "CCITTFaxDecode" : Return def.PdfFilters.CCITTFAXDecode
             Case "DCTDecode" : Return def.PdfFilters.DCTDecode
             Case "JBIG2Decode" : Return def.PdfFilters.JBIG2Decode
             Case "JPXDecode" : Return def.PdfFilters.JPXDecode

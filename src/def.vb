@@ -103,7 +103,7 @@ Public Module def
     Friend Const PDF_ASCII85DECODE As String = "ASCII85Decode"
     Friend Const PDF_LZWDECODE As String = "LZWDecode"
     Friend Const PDF_RUNLENGTHDECODE As String = "RunLengthDecode"
-    Friend Const PDF_CCITTFAXDECODE As String = "CCITTFAXDecode"
+    Friend Const PDF_CCITTFAXDECODE As String = "CCITTFaxDecode"
     Friend Const PDF_JBIG2DECODE As String = "JBIG2Decode"
     Friend Const PDF_DCTDECODE As String = "DCTDecode"
     Friend Const PDF_JPXDECODE As String = "JPXDecode"
