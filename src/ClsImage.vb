@@ -118,6 +118,7 @@ Public Class ClsImage
 
         'on verifie le type de l'image
         If Not img.RawFormat.Equals(System.Drawing.Imaging.ImageFormat.Jpeg) Then
+            img.Dispose()
             Err.Raise(513, , "Image format not supported")
         End If
 

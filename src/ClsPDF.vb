@@ -85,6 +85,7 @@ Public Class ClsPDF
 
         'on verifie que le fichier est bien un fichier pdf
         If Not IsFilePDF() Then
+            Close()
             Err.Raise(513, , "The file is not a PDF")
         End If
         'on verifie si le pdf est lineariser
@@ -96,6 +97,7 @@ Public Class ClsPDF
         'on lit toutes les tables de sections croisees a partir du bas (les dernieres d'abord) pour avoir
         'la table de section croisee principale
         If Not _pdfReader.ReadBottomCrossReferenceTable(_xrefTable) Then
+            Close()
             Err.Raise(513, , "Error while reading the cross-reference table")
         End If
 
@@ -592,6 +594,7 @@ Public Class ClsPDF
 
             _pageCount = _pageTree.PageInformationDictionnary.Item("Count").GetLong()
         Catch ex As Exception
+            Close()
             Err.Raise(513, , "Error reading pages' definition")
         End Try
     End Sub
@@ -696,6 +699,7 @@ Public Class ClsPDF
             End If
 
         Catch ex As Exception
+            Close()
             Err.Raise(513, , "Error while reading the catalog object")
         End Try
     End Sub

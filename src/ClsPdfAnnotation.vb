@@ -95,7 +95,7 @@ Public Class ClsPdfAnnotation
     End Property
 
     Private Function AnnotationTypeToString(ByVal type As AnnotationTypes) As String
-        Select Case Me.SubType
+        Select Case type
             Case AnnotationTypes.Text
                 Return "Text"
             Case Else

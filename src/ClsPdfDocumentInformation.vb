@@ -23,7 +23,6 @@ Public Class ClsPdfDocumentInformation
         Get
             Dim buffer As String
             buffer = ModificationDate
-            Modified()
             Return buffer
         End Get
     End Property

@@ -46,9 +46,8 @@ Friend Module util
                 'Get the referenced object
                 obj = pdf.GetPdfObjectFromIndirectReferenceObject(obj)
                 obj.ParseChildObjects()
-                ' Unlike the array version, this takes Child(0) without checking how many children
-                ' were parsed.
-                dictionnary = obj.Child(0).GetPdfDictionnary
+                ' An object with no children gives Nothing.
+                If obj.ChildsCount > 0 Then dictionnary = obj.Child(0).GetPdfDictionnary
 
             Case def.PdfObjectTypes.DictionaryObject
                 'The dictionnary is a direct object 
