@@ -112,7 +112,7 @@ Public Class ClsPDF
         Dim trailerDict As clsPdfDictionnary
         Dim visitedXrefPositions As New Dictionary(Of Long, Boolean)
         visitedXrefPositions(_lastXrefTable) = True
-        pos = _trailerDictionnary.Item("Prev")
+        pos = _trailerDictionnary.Item(def.PDF_PREV)
 
         While Not pos Is Nothing
             'une table deja lue termine le parcours
@@ -127,7 +127,7 @@ Public Class ClsPDF
             _pdfReader.ReadCrossReferenceTable(_xrefTable)
             'on lit le trailer
             trailerDict = _pdfReader.ReadTrailer(_pdfReader.Reader.ReaderPosition).GetPdfDictionnary
-            pos = trailerDict.Item("Prev")
+            pos = trailerDict.Item(def.PDF_PREV)
 
             AddToTrailer(trailerDict)
         End While
@@ -139,7 +139,7 @@ Public Class ClsPDF
         ReadCatalog()
 
         'on lit toutes les pages
-        ReadAllPageTree(_catalogDictionnary.Item("Pages"))
+        ReadAllPageTree(_catalogDictionnary.Item(def.PDF_PAGES))
 
         'on lit le dictionnaire de chiffrement si present
         ReadEncryptionDictionnary()
@@ -206,7 +206,7 @@ Public Class ClsPDF
     ''' <remarks></remarks>
     Public ReadOnly Property IsEncrypt() As Boolean
         Get
-            Return _trailerDictionnary.ContainsKey("Encrypt")
+            Return _trailerDictionnary.ContainsKey(def.PDF_ENCRYPT)
         End Get
     End Property
 
@@ -361,7 +361,7 @@ Public Class ClsPDF
         If _documentInformation.ObjectNumber = -1 Then
             _documentInformation.ObjectNumber = _pdfWriter.AllocateObjectNumber
             _documentInformation.GenerationNumber = 0
-            _trailerDictionnary.Add("Info", CreateIndirectReferenceObject(_documentInformation.ObjectNumber, 0), True)
+            _trailerDictionnary.Add(def.PDF_INFO, CreateIndirectReferenceObject(_documentInformation.ObjectNumber, 0), True)
         End If
 
         'on ecrit le document information
@@ -475,7 +475,7 @@ Public Class ClsPDF
             Dim obj As clsPdfBaseObject
 
             'on cherche l'objet Encrypt du trailer
-            obj = _trailerDictionnary.Item("Encrypt")
+            obj = _trailerDictionnary.Item(def.PDF_ENCRYPT)
 
             If Not obj Is Nothing Then
                 'on lit l'objet
@@ -500,7 +500,7 @@ Public Class ClsPDF
         Dim obj As clsPdfBaseObject
 
         'on cherche l'objet Info du trailer
-        obj = _trailerDictionnary.Item("Info")
+        obj = _trailerDictionnary.Item(def.PDF_INFO)
 
         'si Info n'est pas nothing
         If Not obj Is Nothing Then
@@ -556,7 +556,7 @@ Public Class ClsPDF
 
                     dict = obj.Child(0).GetPdfDictionnary
                     'on regarde si une clef Linearized existe
-                    If dict.ContainsKey("Linearized") Then
+                    If dict.ContainsKey(def.PDF_LINEARIZED) Then
                         _linearizedDictionnary = dict
                         isLinearized1 = True
                         'on sauvegarde la position
@@ -592,7 +592,7 @@ Public Class ClsPDF
 
             ReadPages(GetPdfObjectFromIndirectReferenceObject(obj), _pageTree, pageNumber)
 
-            _pageCount = _pageTree.PageInformationDictionnary.Item("Count").GetLong()
+            _pageCount = _pageTree.PageInformationDictionnary.Item(def.PDF_COUNT).GetLong()
         Catch ex As Exception
             Close()
             Err.Raise(513, , "Error reading pages' definition")
@@ -611,7 +611,7 @@ Public Class ClsPDF
                 Dim kidsObject As clsPdfBaseObject
                 Dim kids As List(Of clsPdfBaseObject)
 
-                kidsObject = pageTree.PageInformationDictionnary.Item("Kids")
+                kidsObject = pageTree.PageInformationDictionnary.Item(def.PDF_KIDS)
 
                 kids = kidsObject.GetArray
 
@@ -651,10 +651,10 @@ Public Class ClsPDF
                 pageDictObj = pageDict.Child(0).GetPdfDictionnary
 
                 'on recupere le type de page (Pages ou Page)
-                typeName = pageDictObj.Item("Type")
+                typeName = pageDictObj.Item(def.PDF_TYPE)
 
                 Select Case typeName.GetString
-                    Case "Pages" 'c'est une page tree
+                    Case def.PDF_PAGES 'c'est une page tree
 
                         infoPages = New clsPDFPageTree()
                         infoPages.ObjectNumber = p.ObjectNumber
@@ -664,7 +664,7 @@ Public Class ClsPDF
                         'on lit les pages
                         ReadPages(pageDict, infoPages, pageNumber)
 
-                    Case "Page" 'c'est une page leaf
+                    Case def.PDF_PAGE 'c'est une page leaf
                         infoPages = New clsPDFPageTree()
                         pageTree.AddChild(infoPages)
 
@@ -690,7 +690,7 @@ Public Class ClsPDF
         Try
             Dim obj As clsPdfBaseObject
             'on lit le dictionnaire principal
-            obj = _trailerDictionnary.Item("Root")
+            obj = _trailerDictionnary.Item(def.PDF_ROOT)
 
             _catalogDictionnary = _pdfReader.ReadCatalog(GetPdfObjectPosition(obj))
 
@@ -788,7 +788,7 @@ Public Class ClsPDF
 
         If obj.Type() = PdfObjectTypes.CommentObject Then
             _version = obj.GetString()
-            isPDF = _version.StartsWith("PDF")
+            isPDF = _version.StartsWith(def.PDF_TOKEN)
         End If
 
         Return isPDF

@@ -16,7 +16,7 @@ Public Class ClsPdfAnnotation
 
     Public WriteOnly Property SetCharacteristic() As AnnotationFlags
         Set(ByVal value As AnnotationFlags)
-            Me.Add("F", CreateNumericObject(CLng(value)))
+            Me.Add(def.PDF_F, CreateNumericObject(CLng(value)))
         End Set
     End Property
 
@@ -28,13 +28,13 @@ Public Class ClsPdfAnnotation
     ''' <remarks></remarks>
     Public Property SubType() As AnnotationTypes
         Get
-            Return StringToAnnotationType(MyBase.GetDate("Subtype"))
+            Return StringToAnnotationType(MyBase.GetDate(def.PDF_SUBTYPE))
         End Get
 
         Set(ByVal value As AnnotationTypes)
             Dim subtype As String
             subtype = Me.AnnotationTypeToString(value)
-            MyBase.Add("Subtype", CreateNameObject(subtype), True)
+            MyBase.Add(def.PDF_SUBTYPE, CreateNameObject(subtype), True)
         End Set
     End Property
 
@@ -46,11 +46,11 @@ Public Class ClsPdfAnnotation
     ''' <remarks></remarks>
     Public Property Contents() As String
         Get
-            Return MyBase.GetString("Contents")
+            Return MyBase.GetString(def.PDF_CONTENTS)
         End Get
 
         Set(ByVal value As String)
-            MyBase.Add("Contents", CreateLiteralStringObject(value), True)
+            MyBase.Add(def.PDF_CONTENTS, CreateLiteralStringObject(value), True)
         End Set
     End Property
 
@@ -67,7 +67,7 @@ Public Class ClsPdfAnnotation
     Public Function HasCharacteristic(ByVal flag As AnnotationFlags) As Boolean
 
         Dim flagObj As clsPdfBaseObject
-        flagObj = MyBase.Item("F")
+        flagObj = MyBase.Item(def.PDF_F)
         Dim flagValue As Long
         If Not flagObj Is Nothing Then
             flagValue = flagObj.GetLong
@@ -86,18 +86,18 @@ Public Class ClsPdfAnnotation
     ''' <remarks></remarks>
     Friend Property Rectangle() As PdfRectangle
         Get
-            Return MyBase.GetRectangle("Rect")
+            Return MyBase.GetRectangle(def.PDF_RECT)
         End Get
 
         Set(ByVal value As PdfRectangle)
-            MyBase.Add("Rect", CreateRectangleObject(value), True)
+            MyBase.Add(def.PDF_RECT, CreateRectangleObject(value), True)
         End Set
     End Property
 
     Private Function AnnotationTypeToString(ByVal type As AnnotationTypes) As String
         Select Case type
             Case AnnotationTypes.Text
-                Return "Text"
+                Return def.PDF_TEXT
             Case Else
                 Return ""
         End Select
@@ -105,7 +105,7 @@ Public Class ClsPdfAnnotation
 
     Private Function StringToAnnotationType(ByVal type As String) As AnnotationTypes
         Select Case type
-            Case "Text"
+            Case def.PDF_TEXT
                 Return AnnotationTypes.Text
             Case Else
                 Return AnnotationTypes.Text

@@ -45,7 +45,7 @@ Public Class ClsPdfDocumentInformation
             Dim buffer As String
             ' Read through GetDate rather than GetString, like ModDate. There is no setter, so the
             ' creation date is never changed here.
-            buffer = GetDate("CreationDate")
+            buffer = GetDate(def.PDF_CREATIONDATE)
             Return buffer
         End Get
     End Property
@@ -55,13 +55,13 @@ Public Class ClsPdfDocumentInformation
     Public Property Producer() As String
         Get
             Dim buffer As String
-            buffer = GetString("Producer")
+            buffer = GetString(def.PDF_PRODUCER)
             Return buffer
         End Get
         Set(ByVal Value As String)
             ' Stored as a literal string object and flagged as modified. Creator, Keywords,
             ' Subject, Title and Author follow the same pattern.
-            Add("Producer", util.CreateLiteralStringObject(Value), True)
+            Add(def.PDF_PRODUCER, util.CreateLiteralStringObject(Value), True)
             Modified()
         End Set
     End Property
@@ -71,11 +71,11 @@ Public Class ClsPdfDocumentInformation
     Public Property Creator() As String
         Get
             Dim buffer As String
-            buffer = GetString("Creator")
+            buffer = GetString(def.PDF_CREATOR)
             Return buffer
         End Get
         Set(ByVal Value As String)
-            Add("Creator", util.CreateLiteralStringObject(Value), True)
+            Add(def.PDF_CREATOR, util.CreateLiteralStringObject(Value), True)
             Modified()
         End Set
     End Property
@@ -85,11 +85,11 @@ Public Class ClsPdfDocumentInformation
     Public Property Keywords() As String
         Get
             Dim buffer As String
-            buffer = GetString("Keywords")
+            buffer = GetString(def.PDF_KEYWORDS)
             Return buffer
         End Get
         Set(ByVal Value As String)
-            Add("Keywords", util.CreateLiteralStringObject(Value), True)
+            Add(def.PDF_KEYWORDS, util.CreateLiteralStringObject(Value), True)
             Modified()
         End Set
     End Property
@@ -99,11 +99,11 @@ Public Class ClsPdfDocumentInformation
     Public Property Subject() As String
         Get
             Dim buffer As String
-            buffer = GetString("Subject")
+            buffer = GetString(def.PDF_SUBJECT)
             Return buffer
         End Get
         Set(ByVal Value As String)
-            Add("Subject", util.CreateLiteralStringObject(Value), True)
+            Add(def.PDF_SUBJECT, util.CreateLiteralStringObject(Value), True)
             Modified()
         End Set
     End Property
@@ -113,11 +113,11 @@ Public Class ClsPdfDocumentInformation
     Public Property Title() As String
         Get
             Dim buffer As String
-            buffer = GetString("Title")
+            buffer = GetString(def.PDF_TITLE)
             Return buffer
         End Get
         Set(ByVal Value As String)
-            Add("Title", util.CreateLiteralStringObject(Value), True)
+            Add(def.PDF_TITLE, util.CreateLiteralStringObject(Value), True)
             Modified()
         End Set
     End Property
@@ -127,11 +127,11 @@ Public Class ClsPdfDocumentInformation
     Public Property Author() As String
         Get
             Dim buffer As String
-            buffer = GetString("Author")
+            buffer = GetString(def.PDF_AUTHOR)
             Return buffer
         End Get
         Set(ByVal Value As String)
-            Add("Author", util.CreateLiteralStringObject(Value), True)
+            Add(def.PDF_AUTHOR, util.CreateLiteralStringObject(Value), True)
             Modified()
         End Set
     End Property
@@ -140,13 +140,13 @@ Public Class ClsPdfDocumentInformation
     Friend Property ModificationDate() As String
         Get
             Dim buffer As String
-            buffer = GetDate("ModDate")
+            buffer = GetDate(def.PDF_MODDATE)
             Return buffer
         End Get
         Set(ByVal Value As String)
             ' Unlike the public setters this one does not call Modified. SetModificationDate does
             ' that after storing.
-            Add("ModDate", util.CreateLiteralStringObject(Value), True)
+            Add(def.PDF_MODDATE, util.CreateLiteralStringObject(Value), True)
         End Set
     End Property
 End Class

@@ -11,7 +11,7 @@ Public Class clsPdfEncryption
 
     Friend Sub New(ByVal dict As Hashtable)
         MyBase.New(dict)
-        Dim item As clsPdfBaseObject = Me.Item("P")
+        Dim item As clsPdfBaseObject = Me.Item(def.PDF_P)
         If Not item Is Nothing Then
             _hasUserRight = True
             _userRights = item.GetLong
@@ -27,7 +27,7 @@ Public Class clsPdfEncryption
 
     Public ReadOnly Property Filter() As String
         Get
-            Return GetString("Filter")
+            Return GetString(def.PDF_FILTER)
         End Get
     End Property
 

@@ -30,7 +30,7 @@ Public Class ClsPdfPageInformation
             Dim item As clsPdfBaseObject
             ' Rotate may be inherited from an ancestor page tree node. It is 0 when no node on the
             ' path defines it.
-            item = GetInheritedAttribute("Rotate")
+            item = GetInheritedAttribute(def.PDF_ROTATE)
             If Not item Is Nothing Then
                 Select Case item.GetLong
                     Case 0 : Return def.PageRotationTypes.Rotation_0
@@ -43,7 +43,7 @@ Public Class ClsPdfPageInformation
             End If
         End Get
         Set(ByVal Value As def.PageRotationTypes)
-            Add("Rotate", util.CreateNumericObject(Value), True)
+            Add(def.PDF_ROTATE, util.CreateNumericObject(Value), True)
             Modified()
         End Set
     End Property
@@ -55,7 +55,7 @@ Public Class ClsPdfPageInformation
             Dim item As clsPdfBaseObject
             ' MediaBox may be inherited. For example, [0 0 612 792] gives 612. The width is 0 when
             ' no node on the path has a MediaBox.
-            item = GetInheritedAttribute("MediaBox")
+            item = GetInheritedAttribute(def.PDF_MEDIABOX)
             If Not item Is Nothing Then
                 Dim rect As def.PdfRectangle = item.GetRectangle
                 Return rect.urx - rect.llx
@@ -71,7 +71,7 @@ Public Class ClsPdfPageInformation
         Get
             Dim item As clsPdfBaseObject
             ' Read from this page only, not inherited. Defaults to 1 when absent.
-            item = Me.Item("UserUnit")
+            item = Me.Item(def.PDF_USERUNIT)
             If Not item Is Nothing Then Return item.GetDouble Else Return 1
         End Get
     End Property
@@ -87,8 +87,8 @@ Public Class ClsPdfPageInformation
         _addedImageNames.Clear()
         _addedStreams.Clear()
         _addedAnnotations.Clear()
-        Remove("Contents")
-        Remove("Annots")
+        Remove(def.PDF_CONTENTS)
+        Remove(def.PDF_ANNOTS)
         Modified()
     End Sub
 
@@ -163,7 +163,7 @@ Public Class ClsPdfPageInformation
         Dim image As ClsImage
         Dim buffer As clsPdfBaseObject
         Dim res As clsPdfDictionnary = Nothing
-        buffer = GetInheritedAttribute("Resources")
+        buffer = GetInheritedAttribute(def.PDF_RESOURCES)
         ' Resources may come from an ancestor. In either case the result is stored on this page
         ' below.
         If Not buffer Is Nothing Then res = util.GetPdfDictionnaryFromDirectOrIndirectReference(buffer, _pdf)
@@ -172,7 +172,7 @@ Public Class ClsPdfPageInformation
         ' Without any Resources dictionary nothing is written, and the added images get no XObject
         ' entry.
         If Not res Is Nothing Then
-            buffer = res.Item("XObject")
+            buffer = res.Item(def.PDF_XOBJECT)
             If buffer Is Nothing Then
                 xotype = New clsPdfDictionnary
             Else
@@ -187,16 +187,16 @@ Public Class ClsPdfPageInformation
             Next
             'add procset
             Dim ressource As New List(Of clsPdfBaseObject)
-            buffer = util.CreateNameObject("PDF")
+            buffer = util.CreateNameObject(def.PDF_PDF)
             ressource.Add(buffer)
-            buffer = util.CreateNameObject("ImageC")
+            buffer = util.CreateNameObject(def.PDF_IMAGEC)
             ressource.Add(buffer)
-            buffer = util.CreateNameObject("Text")
+            buffer = util.CreateNameObject(def.PDF_TEXT)
             ressource.Add(buffer)
             ' ProcSet is set to PDF, ImageC and Text, whatever it held before.
-            res.Add("ProcSet", util.CreateArrayObject(ressource), True)
-            res.Add("XObject", util.CreateDictionnaryObject(xotype), True)
-            Me.Add("Resources", util.CreateDictionnaryObject(res), True)
+            res.Add(def.PDF_PROCSET, util.CreateArrayObject(ressource), True)
+            res.Add(def.PDF_XOBJECT, util.CreateDictionnaryObject(xotype), True)
+            Me.Add(def.PDF_RESOURCES, util.CreateDictionnaryObject(res), True)
         End If
     End Sub
 
@@ -205,7 +205,7 @@ Public Class ClsPdfPageInformation
         ' Always written as an array, even with zero or one reference. Added streams appear only
         ' once they are registered through AddContentIndirectReference before this call.
         newItem = util.CreateArrayObject(_currentContents)
-        Me.Add("Contents", newItem, True)
+        Me.Add(def.PDF_CONTENTS, newItem, True)
     End Sub
 
     Friend Sub SaveAnnotations()
@@ -213,7 +213,7 @@ Public Class ClsPdfPageInformation
         ' Added annotations appear only once they are registered through
         ' AddAnnotationIndirectReference before this call.
         newItem = util.CreateArrayObject(_currentAnnotations)
-        Me.Add("Annots", newItem, True)
+        Me.Add(def.PDF_ANNOTS, newItem, True)
     End Sub
 
     Friend Sub AddContentIndirectReference(ByVal objectNumber As Long, ByVal generationNumber As Long)
@@ -245,7 +245,7 @@ Public Class ClsPdfPageInformation
         Dim contents As clsPdfBaseObject
         Dim item As clsPdfBaseObject
         Dim array As List(Of clsPdfBaseObject)
-        contents = Me.Item("Contents")
+        contents = Me.Item(def.PDF_CONTENTS)
         ' Only indirect references are kept. Direct entries in an array are dropped, and any other
         ' Contents type adds nothing.
         If Not contents Is Nothing Then
@@ -281,7 +281,7 @@ Public Class ClsPdfPageInformation
         Dim annotsArray As List(Of clsPdfBaseObject)
         Dim item As clsPdfBaseObject
         Dim annots As clsPdfBaseObject
-        annots = Me.Item("Annots")
+        annots = Me.Item(def.PDF_ANNOTS)
         If Not annots Is Nothing Then
             ' Annots may be a direct array or a reference to one. When no array is obtained, the
             ' list stays empty.

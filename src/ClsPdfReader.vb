@@ -107,14 +107,14 @@ Class ClsPdfReader
         Try
             previous = _pdfReader.ReaderPosition
             s = _pdfReader.GetWord
-            If s = "xref" Then
+            If s = def.PDF_XREF Then
                 While _pdfReader.Eof = False
                     ' The private overload steps back one character from the position it receives,
                     ' the same offset used before calling this method.
                     Me.ReadCrossReferenceTable(_pdfReader.ReaderPosition, xrefTable)
                     previousPos = _pdfReader.ReaderPosition
                     s = _pdfReader.GetWord
-                    If s = "trailer" Then
+                    If s = def.PDF_TRAILER Then
                         Exit While
                     Else
                         ' The word is not the trailer, so rewind and reread it as the next
@@ -190,9 +190,9 @@ Class ClsPdfReader
             'Get the f or n letter
             s = _pdfReader.GetWord
             Select Case s
-                Case Is = "f"
+                Case Is = def.PDF_FREEOBJECT
                     item.Free = True
-                Case Is = "n"
+                Case Is = def.PDF_USEDOBJECT
                     item.Free = False
                 Case Else
                     Err.Raise(513, , "Error while reading a cross-reference table")
@@ -217,7 +217,7 @@ Class ClsPdfReader
         _pdfReader.Orientation = def.ReadOrientations.Backward
         Try
             Try
-                While s <> "trailer"
+                While s <> def.PDF_TRAILER
                     s = _pdfReader.GetWord()
                     If _pdfReader.ReaderPosition <= 0 Then Exit Try
                 End While
@@ -244,7 +244,7 @@ Class ClsPdfReader
         _pdfReader.Orientation = def.ReadOrientations.Backward
         Try
             Try
-                While s <> "startxref"
+                While s <> def.PDF_STARTXREF
                     s = _pdfReader.GetWord()
                     If _pdfReader.ReaderPosition <= 0 Then Exit Try
                 End While

@@ -334,11 +334,11 @@ Friend Class clsPDFBaseReader
     possibleGenerationNumber = GetWord()
     possibleObjectKey = GetWord()
 
-    If possibleObjectKey = "R" Then
+    If possibleObjectKey = def.PDF_REFERENCE Then
       pdfObject.Type = def.PdfObjectTypes.IndirectReferenceObject
       pdfObject.ObjectNumber = pdfObject.GetLong
       pdfObject.GenerationNumber = Convert.ToInt64(possibleGenerationNumber)
-    ElseIf possibleObjectKey = "obj" Then
+    ElseIf possibleObjectKey = def.PDF_OBJ Then
       pdfObject.ObjectNumber = pdfObject.GetLong
       pdfObject.GenerationNumber = Convert.ToInt64(possibleGenerationNumber)
       GetIndirectObject(pdfObject)
@@ -603,11 +603,11 @@ Friend Class clsPDFBaseReader
     Orientation = def.ReadOrientations.Forward
     ReaderPosition = 0
     _eof = False
-    StringToByteArray("endobj", _endobj)
-    StringToByteArray("stream", _stream)
-    StringToByteArray("endstream", _endstream)
-    StringToByteArray("true", _true)
-    StringToByteArray("false", _false)
+    StringToByteArray(def.PDF_ENDOBJ, _endobj)
+    StringToByteArray(def.PDF_STREAM, _stream)
+    StringToByteArray(def.PDF_ENDSTREAM, _endstream)
+    StringToByteArray(def.PDF_TRUE, _true)
+    StringToByteArray(def.PDF_FALSE, _false)
   End Sub
 
   Private Sub StringToByteArray(ByVal s As String, ByRef b() As Byte)

@@ -25,7 +25,7 @@ Friend Class clsPdfStreamObject
     Public Property Filter() As def.PdfFilters
         Get
             Dim item As clsPdfBaseObject
-            item = _dictionnary.Item("Filter")
+            item = _dictionnary.Item(def.PDF_FILTER)
             ' Throws when there is no Filter entry. Any name not listed below reads as NoFilter.
             Return StringToFilterType(item.GetString)
         End Get
@@ -34,16 +34,16 @@ Friend Class clsPdfStreamObject
             ' NoFilter and unlisted values map to an empty name, which removes the Filter entry.
             s = FilterTypeToString(Value)
             If s = "" Then
-                _dictionnary.Remove("Filter")
+                _dictionnary.Remove(def.PDF_FILTER)
             Else
-                _dictionnary.Add("Filter", util.CreateNameObject(s), True)
+                _dictionnary.Add(def.PDF_FILTER, util.CreateNameObject(s), True)
             End If
         End Set
     End Property
 
     Public Sub SetStreamLength()
         ' Counts only the bytes present at call time, so call it after the last AddValue.
-        _dictionnary.Add("Length", util.CreateNumericObject(_streamObject.Value.Length), True)
+        _dictionnary.Add(def.PDF_LENGTH, util.CreateNumericObject(_streamObject.Value.Length), True)
     End Sub
 
     Public Sub AddValue(ByVal b As Byte)
@@ -56,28 +56,28 @@ Friend Class clsPdfStreamObject
 
     Private Function FilterTypeToString(ByVal type As def.PdfFilters) As String
         Select Case type
-            Case def.PdfFilters.ASCII85Decode : Return "ASCII85Decode"
-            Case def.PdfFilters.ASCIIHexDecode : Return "ASCIIHexDecode"
-            Case def.PdfFilters.CCITTFAXDecode : Return "CCITTFaxDecode"
-            Case def.PdfFilters.DCTDecode : Return "DCTDecode"
-            Case def.PdfFilters.JBIG2Decode : Return "JBIG2Decode"
-            Case def.PdfFilters.JPXDecode : Return "JPXDecode"
-            Case def.PdfFilters.LZWDecode : Return "LZWDecode"
-            Case def.PdfFilters.RunLengthDecode : Return "RunLengthDecode"
+            Case def.PdfFilters.ASCII85Decode : Return def.PDF_ASCII85DECODE
+            Case def.PdfFilters.ASCIIHexDecode : Return def.PDF_ASCIIHEXDECODE
+            Case def.PdfFilters.CCITTFAXDecode : Return def.PDF_CCITTFAXDECODE
+            Case def.PdfFilters.DCTDecode : Return def.PDF_DCTDECODE
+            Case def.PdfFilters.JBIG2Decode : Return def.PDF_JBIG2DECODE
+            Case def.PdfFilters.JPXDecode : Return def.PDF_JPXDECODE
+            Case def.PdfFilters.LZWDecode : Return def.PDF_LZWDECODE
+            Case def.PdfFilters.RunLengthDecode : Return def.PDF_RUNLENGTHDECODE
             Case Else : Return ""
         End Select
     End Function
 
     Private Function StringToFilterType(ByVal type As String) As def.PdfFilters
         Select Case type
-            Case "ASCII85Decode" : Return def.PdfFilters.ASCII85Decode
-            Case "ASCIIHexDecode" : Return def.PdfFilters.ASCIIHexDecode
-            Case "CCITTFaxDecode" : Return def.PdfFilters.CCITTFAXDecode
-            Case "DCTDecode" : Return def.PdfFilters.DCTDecode
-            Case "JBIG2Decode" : Return def.PdfFilters.JBIG2Decode
-            Case "JPXDecode" : Return def.PdfFilters.JPXDecode
-            Case "LZWDecode" : Return def.PdfFilters.LZWDecode
-            Case "RunLengthDecode" : Return def.PdfFilters.RunLengthDecode
+            Case def.PDF_ASCII85DECODE : Return def.PdfFilters.ASCII85Decode
+            Case def.PDF_ASCIIHEXDECODE : Return def.PdfFilters.ASCIIHexDecode
+            Case def.PDF_CCITTFAXDECODE : Return def.PdfFilters.CCITTFAXDecode
+            Case def.PDF_DCTDECODE : Return def.PdfFilters.DCTDecode
+            Case def.PDF_JBIG2DECODE : Return def.PdfFilters.JBIG2Decode
+            Case def.PDF_JPXDECODE : Return def.PdfFilters.JPXDecode
+            Case def.PDF_LZWDECODE : Return def.PdfFilters.LZWDecode
+            Case def.PDF_RUNLENGTHDECODE : Return def.PdfFilters.RunLengthDecode
             Case Else : Return def.PdfFilters.NoFilter
         End Select
     End Function

@@ -56,7 +56,7 @@ Friend Class ClsPdfWriter
             _updateXrefPosition = _binWriter.BaseStream.Position
 
             'Write xref 
-            Write("xref")
+            Write(def.PDF_XREF)
             Write(ControlChars.CrLf)
 
             Dim i As Integer = 0
@@ -94,22 +94,22 @@ Friend Class ClsPdfWriter
     ''' to the previous one.
     ''' </summary>
     Public Sub WriteTrailer(ByVal lastXrefPosition As Long, ByVal xrefCount As Integer, ByRef currentTrailer As clsPdfDictionnary)
-        Write("trailer")
+        Write(def.PDF_TRAILER)
         Write(ControlChars.CrLf)
 
         'Add Prev to currentTrailer
-        currentTrailer.Add("Size", CreateNumericObject(xrefCount + _objectAllocatedCount), True)
-        currentTrailer.Add("Prev", CreateNumericObject(lastXrefPosition), True)
+        currentTrailer.Add(def.PDF_SIZE, CreateNumericObject(xrefCount + _objectAllocatedCount), True)
+        currentTrailer.Add(def.PDF_PREV, CreateNumericObject(lastXrefPosition), True)
 
         WriteDictionnary(currentTrailer)
         Write(ControlChars.CrLf)
 
-        Write("startxref")
+        Write(def.PDF_STARTXREF)
         Write(ControlChars.CrLf)
         ' This is the offset saved by WriteXRef, so WriteXRef must run before this method.
         Write(_updateXrefPosition.ToString)
         Write(ControlChars.CrLf)
-        Write("%%EOF")
+        Write(def.PDF_EOF)
     End Sub
 
     ''' <summary>
@@ -245,10 +245,10 @@ Friend Class ClsPdfWriter
         Select Case booleanObject.SubType
             Case def.PdfObjectSubTypes.TrueObject
                 Write(" ")
-                Write("true")
+                Write(def.PDF_TRUE)
             Case def.PdfObjectSubTypes.FalseObject
                 Write(" ")
-                Write("false")
+                Write(def.PDF_FALSE)
             Case Else
                 'Nothing to do
         End Select
@@ -276,11 +276,11 @@ Friend Class ClsPdfWriter
 
         ' PDF requires an end-of-line after the stream keyword, before the data begins.
         Write(ControlChars.CrLf)
-        Write("stream") 'Se termina con Chr(10)
+        Write(def.PDF_STREAM) 'Se termina con Chr(10)
         Write(ControlChars.CrLf)
         _binWriter.Write(streamObject.Value)
         Write(ControlChars.CrLf)
-        Write("endstream") 'Se termina con Chr(10)
+        Write(def.PDF_ENDSTREAM) 'Se termina con Chr(10)
         Write(ControlChars.CrLf)
     End Sub
 
@@ -338,7 +338,7 @@ Friend Class ClsPdfWriter
         Write(" ")
         Write(generationNumber.ToString)
         Write(" ")
-        Write("obj")
+        Write(def.PDF_OBJ)
         Write(ControlChars.CrLf)
 
         Return indirectObj
@@ -347,7 +347,7 @@ Friend Class ClsPdfWriter
     Private Sub EndWriteIndirectObject(ByVal indirectObject As clsPdfBaseObject)
         'here we write the standard wording for an object end
         Write(" ")
-        Write("endobj")
+        Write(def.PDF_ENDOBJ)
         Write(ControlChars.CrLf)
 
         ' Only objects that reach this call get an xref entry.

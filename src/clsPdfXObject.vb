@@ -8,7 +8,7 @@ Friend Class clsPdfXObject
     Dim _stream As clsPdfStreamObject
 
     Public Sub New()
-        SubType = "Image"
+        SubType = def.PDF_IMAGE
         _stream = New clsPdfStreamObject
         BitsPerComponent = 8
         ColorSpace = def.ColorSpaces.DeviceRGB
@@ -43,57 +43,57 @@ Friend Class clsPdfXObject
 
     Public Property BitsPerComponent() As Long
         Get
-            Return Item("BitsPerComponent").GetLong
+            Return Item(def.PDF_BITSPERCOMPONENT).GetLong
         End Get
         Set(ByVal value As Long)
-            Add("BitsPerComponent", CreateNumericObject(value), True)
+            Add(def.PDF_BITSPERCOMPONENT, CreateNumericObject(value), True)
         End Set
     End Property
 
     Public Property ColorSpace() As def.ColorSpaces
         Get
             ' Any name other than the three device spaces reads back as DeviceRGB.
-            Return StringToColorSpaceType(Item("ColorSpace").GetString)
+            Return StringToColorSpaceType(Item(def.PDF_COLORSPACE).GetString)
         End Get
         Set(ByVal value As def.ColorSpaces)
             Dim type As String = ColorSpaceTypeToString(value)
-            Add("ColorSpace", CreateNameObject(type), True)
+            Add(def.PDF_COLORSPACE, CreateNameObject(type), True)
         End Set
     End Property
 
     Public Property Width() As Long
         Get
-            Return Item("Width").GetLong
+            Return Item(def.PDF_WIDTH).GetLong
         End Get
         Set(ByVal value As Long)
-            Add("Width", CreateNumericObject(value), True)
+            Add(def.PDF_WIDTH, CreateNumericObject(value), True)
         End Set
     End Property
 
     Public Property Height() As Long
         Get
-            Return Item("Height").GetLong
+            Return Item(def.PDF_HEIGHT).GetLong
         End Get
         Set(ByVal value As Long)
-            Add("Height", CreateNumericObject(value), True)
+            Add(def.PDF_HEIGHT, CreateNumericObject(value), True)
         End Set
     End Property
 
     Public Property BoundingBox() As def.PdfRectangle
         Get
-            Return Item("BBox").GetRectangle
+            Return Item(def.PDF_BBOX).GetRectangle
         End Get
         Set(ByVal value As def.PdfRectangle)
-            Add("BBox", CreateRectangleObject(value), True)
+            Add(def.PDF_BBOX, CreateRectangleObject(value), True)
         End Set
     End Property
 
     Public Property FormType() As Long
         Get
-            Return Item("FormType").GetLong
+            Return Item(def.PDF_FORMTYPE).GetLong
         End Get
         Set(ByVal value As Long)
-            Add("FormType", CreateNumericObject(value), True)
+            Add(def.PDF_FORMTYPE, CreateNumericObject(value), True)
         End Set
     End Property
 
@@ -103,10 +103,10 @@ Friend Class clsPdfXObject
     ''' </summary>
     Public Property SubType() As String
         Get
-            Return Item("Subtype").GetString
+            Return Item(def.PDF_SUBTYPE).GetString
         End Get
         Set(ByVal value As String)
-            Add("Subtype", CreateNameObject(value), True)
+            Add(def.PDF_SUBTYPE, CreateNameObject(value), True)
         End Set
     End Property
 
