@@ -328,11 +328,7 @@ Public Class ClsPDF
 
         End If
         'on cherche la position de l'objet
-        Dim pos As Long
-
-        pos = GetPdfObjectPosition(indirectObject)
-
-        _pdfReader.Reader.ReaderPosition = pos
+        _pdfReader.Reader.ReaderPosition = GetPdfObjectPosition(indirectObject)
 
         Return _pdfReader.Reader.GetObject()
     End Function
@@ -461,10 +457,8 @@ Public Class ClsPDF
     Private Sub AddToTrailer(ByVal trailerDict As clsPdfDictionnary)
 
         Dim key As String
-        Dim value As clsPdfBaseObject
         For Each key In trailerDict.HashTable.Keys
-            value = trailerDict.Item(key)
-            _trailerDictionnary.Add(key, value, False)
+            _trailerDictionnary.Add(key, trailerDict.Item(key), False)
         Next
     End Sub
 
@@ -735,13 +729,7 @@ Public Class ClsPDF
 
     Private Function GetPdfObjectPosition(ByVal obj As clsPdfBaseObject) As Long
 
-        Dim reference As ClsPdfXref
-        Dim pos As Long
-
-        reference = GetPdfObjectXref(obj)
-        pos = reference.Offset()
-
-        Return pos
+        Return GetPdfObjectXref(obj).Offset()
     End Function
 
     ''' <summary>
@@ -758,9 +746,7 @@ Public Class ClsPDF
             reference = Nothing
         End If
 
-        Dim objNumber As Long
-        objNumber = obj.GetLong()
-        reference = GetPdfObjectXref(objNumber)
+        reference = GetPdfObjectXref(obj.GetLong())
         Return reference
 
     End Function
@@ -800,7 +786,6 @@ Public Class ClsPDF
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function GetNextFreeObject() As Long
-        Dim nextFreeNumber As Long = -1
         Dim maxNumber As Long = -1
         Dim key As Long
 
@@ -810,9 +795,7 @@ Public Class ClsPDF
             End If
         Next
 
-        nextFreeNumber = maxNumber + 1
-
-        Return nextFreeNumber
+        Return maxNumber + 1
     End Function
 
 End Class

@@ -16,7 +16,7 @@ Public Class ClsPdfAnnotation
 
     Public WriteOnly Property SetCharacteristic() As AnnotationFlags
         Set(ByVal value As AnnotationFlags)
-            Me.Add(def.PDF_F, CreateNumericObject(CLng(value)))
+            Me.Add(def.PDF_F, CreateNumericObject(value))
         End Set
     End Property
 
@@ -32,9 +32,7 @@ Public Class ClsPdfAnnotation
         End Get
 
         Set(ByVal value As AnnotationTypes)
-            Dim subtype As String
-            subtype = Me.AnnotationTypeToString(value)
-            MyBase.Add(def.PDF_SUBTYPE, CreateNameObject(subtype), True)
+            MyBase.Add(def.PDF_SUBTYPE, CreateNameObject(Me.AnnotationTypeToString(value)), True)
         End Set
     End Property
 

@@ -21,9 +21,7 @@ Public Class ClsPdfDocumentInformation
     'Read only
     Public ReadOnly Property GetModificationDate() As String
         Get
-            Dim buffer As String
-            buffer = ModificationDate
-            Return buffer
+            Return ModificationDate
         End Get
     End Property
 
@@ -42,11 +40,9 @@ Public Class ClsPdfDocumentInformation
     'Read only
     Public ReadOnly Property CreationDate() As String
         Get
-            Dim buffer As String
             ' Read through GetDate rather than GetString, like ModDate. There is no setter, so the
             ' creation date is never changed here.
-            buffer = GetDate(def.PDF_CREATIONDATE)
-            Return buffer
+            Return GetDate(def.PDF_CREATIONDATE)
         End Get
     End Property
 
@@ -54,9 +50,7 @@ Public Class ClsPdfDocumentInformation
     'Read/write
     Public Property Producer() As String
         Get
-            Dim buffer As String
-            buffer = GetString(def.PDF_PRODUCER)
-            Return buffer
+            Return GetString(def.PDF_PRODUCER)
         End Get
         Set(ByVal Value As String)
             ' Stored as a literal string object and flagged as modified. Creator, Keywords,
@@ -70,9 +64,7 @@ Public Class ClsPdfDocumentInformation
     'Read/write
     Public Property Creator() As String
         Get
-            Dim buffer As String
-            buffer = GetString(def.PDF_CREATOR)
-            Return buffer
+            Return GetString(def.PDF_CREATOR)
         End Get
         Set(ByVal Value As String)
             Add(def.PDF_CREATOR, util.CreateLiteralStringObject(Value), True)
@@ -84,9 +76,7 @@ Public Class ClsPdfDocumentInformation
     'Read/write
     Public Property Keywords() As String
         Get
-            Dim buffer As String
-            buffer = GetString(def.PDF_KEYWORDS)
-            Return buffer
+            Return GetString(def.PDF_KEYWORDS)
         End Get
         Set(ByVal Value As String)
             Add(def.PDF_KEYWORDS, util.CreateLiteralStringObject(Value), True)
@@ -98,9 +88,7 @@ Public Class ClsPdfDocumentInformation
     'Read/write
     Public Property Subject() As String
         Get
-            Dim buffer As String
-            buffer = GetString(def.PDF_SUBJECT)
-            Return buffer
+            Return GetString(def.PDF_SUBJECT)
         End Get
         Set(ByVal Value As String)
             Add(def.PDF_SUBJECT, util.CreateLiteralStringObject(Value), True)
@@ -112,9 +100,7 @@ Public Class ClsPdfDocumentInformation
     'Read/write
     Public Property Title() As String
         Get
-            Dim buffer As String
-            buffer = GetString(def.PDF_TITLE)
-            Return buffer
+            Return GetString(def.PDF_TITLE)
         End Get
         Set(ByVal Value As String)
             Add(def.PDF_TITLE, util.CreateLiteralStringObject(Value), True)
@@ -126,9 +112,7 @@ Public Class ClsPdfDocumentInformation
     'Read/write
     Public Property Author() As String
         Get
-            Dim buffer As String
-            buffer = GetString(def.PDF_AUTHOR)
-            Return buffer
+            Return GetString(def.PDF_AUTHOR)
         End Get
         Set(ByVal Value As String)
             Add(def.PDF_AUTHOR, util.CreateLiteralStringObject(Value), True)
@@ -139,9 +123,7 @@ Public Class ClsPdfDocumentInformation
     'The date and time the document was most recently modified, in human-readable form
     Friend Property ModificationDate() As String
         Get
-            Dim buffer As String
-            buffer = GetDate(def.PDF_MODDATE)
-            Return buffer
+            Return GetDate(def.PDF_MODDATE)
         End Get
         Set(ByVal Value As String)
             ' Unlike the public setters this one does not call Modified. SetModificationDate does

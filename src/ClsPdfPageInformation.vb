@@ -201,31 +201,23 @@ Public Class ClsPdfPageInformation
     End Sub
 
     Friend Sub SaveContents()
-        Dim newItem As clsPdfBaseObject
         ' Always written as an array, even with zero or one reference. Added streams appear only
         ' once they are registered through AddContentIndirectReference before this call.
-        newItem = util.CreateArrayObject(_currentContents)
-        Me.Add(def.PDF_CONTENTS, newItem, True)
+        Me.Add(def.PDF_CONTENTS, util.CreateArrayObject(_currentContents), True)
     End Sub
 
     Friend Sub SaveAnnotations()
-        Dim newItem As clsPdfBaseObject
         ' Added annotations appear only once they are registered through
         ' AddAnnotationIndirectReference before this call.
-        newItem = util.CreateArrayObject(_currentAnnotations)
-        Me.Add(def.PDF_ANNOTS, newItem, True)
+        Me.Add(def.PDF_ANNOTS, util.CreateArrayObject(_currentAnnotations), True)
     End Sub
 
     Friend Sub AddContentIndirectReference(ByVal objectNumber As Long, ByVal generationNumber As Long)
-        Dim item As clsPdfBaseObject
-        item = util.CreateIndirectReferenceObject(objectNumber, generationNumber)
-        _currentContents.Add(item)
+        _currentContents.Add(util.CreateIndirectReferenceObject(objectNumber, generationNumber))
     End Sub
 
     Friend Sub AddAnnotationIndirectReference(ByVal objectNumber As Long, ByVal generationNumber As Long)
-        Dim item As clsPdfBaseObject
-        item = util.CreateIndirectReferenceObject(objectNumber, generationNumber)
-        _currentAnnotations.Add(item)
+        _currentAnnotations.Add(util.CreateIndirectReferenceObject(objectNumber, generationNumber))
     End Sub
 
     '----------------------------------

@@ -31,7 +31,6 @@ Class ClsPdfReader
     ''' </summary>
     Public Function ReadCatalog(ByVal position As Long) As clsPdfDictionnary
         Dim catalogRef As clsPdfBaseObject
-        Dim catalog As clsPdfBaseObject
         Dim catalogDictionnary As clsPdfDictionnary = Nothing
 
         Try
@@ -40,8 +39,7 @@ Class ClsPdfReader
             If catalogRef.Type = def.PdfObjectTypes.IndirectObject Then
                 catalogRef.ParseChildObjects()
                 If catalogRef.ChildsCount = 1 Then
-                    catalog = catalogRef.Child(0)
-                    catalogDictionnary = catalog.GetPdfDictionnary
+                    catalogDictionnary = catalogRef.Child(0).GetPdfDictionnary
                 End If
             End If
         Catch ex As Exception

@@ -285,12 +285,10 @@ Friend Class clsPdfBaseObject
   ''' </summary>
   Public Sub AddValue(ByVal dictionnary As clsPdfDictionnary)
     Dim key As String
-    Dim obj As clsPdfBaseObject
 
     For Each key In dictionnary.HashTable.Keys
       AddValue("/" & key & " ")
-      obj = dictionnary.Item(key)
-      AddValue(obj)
+      AddValue(dictionnary.Item(key))
     Next
   End Sub
 
@@ -444,7 +442,7 @@ Friend Class clsPdfBaseObject
           Case "\"
             AddValue("\\")
           Case Else
-            AddValue(CType(c, String))
+            AddValue(c)
         End Select
       Else
         ' se escribe el codigo octal correspondiente 
@@ -509,9 +507,7 @@ Friend Class clsPdfBaseObject
       End If
     Next
 
-    str = s
-
-    LiteralStringValue = str
+    LiteralStringValue = s
   End Function
 
   ''' <summary>
@@ -532,13 +528,11 @@ Friend Class clsPdfBaseObject
   ''' Convert.ToInt64 throws FormatException on text such as "1.5".
   ''' </summary>
   Private Function LongValue() As Long
-    Dim s As String = StringValue()
-    Return Convert.ToInt64(s)
+    Return Convert.ToInt64(StringValue())
   End Function
 
   Private Function DoubleValue() As Double
-    Dim s As String = StringValue()
-    Return Double.Parse(s, def.CultureUS)
+    Return Double.Parse(StringValue(), def.CultureUS)
   End Function
 
 End Class

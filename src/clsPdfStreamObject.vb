@@ -24,10 +24,8 @@ Friend Class clsPdfStreamObject
 
     Public Property Filter() As def.PdfFilters
         Get
-            Dim item As clsPdfBaseObject
-            item = _dictionnary.Item(def.PDF_FILTER)
             ' Throws when there is no Filter entry. Any name not listed below reads as NoFilter.
-            Return StringToFilterType(item.GetString)
+            Return StringToFilterType(_dictionnary.Item(def.PDF_FILTER).GetString)
         End Get
         Set(ByVal Value As def.PdfFilters)
             Dim s As String

@@ -204,8 +204,7 @@ Friend Class ClsPdfWriter
             Write("/")
             Write(key)
             Write(" ")
-            Dim obj As clsPdfBaseObject = dictionnary.Item(key)
-            Write(obj)
+            Write(dictionnary.Item(key))
         Next
         Write(">>")
     End Sub

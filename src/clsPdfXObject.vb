@@ -56,8 +56,7 @@ Friend Class clsPdfXObject
             Return StringToColorSpaceType(Item(def.PDF_COLORSPACE).GetString)
         End Get
         Set(ByVal value As def.ColorSpaces)
-            Dim type As String = ColorSpaceTypeToString(value)
-            Add(def.PDF_COLORSPACE, CreateNameObject(type), True)
+            Add(def.PDF_COLORSPACE, CreateNameObject(ColorSpaceTypeToString(value)), True)
         End Set
     End Property
 

@@ -119,7 +119,6 @@ Friend Module util
     ''' The four numbers are kept in this order, which is the order a PDF rectangle array uses.
     ''' </summary>
     Public Function CreateRectangleObject(ByVal llx As Double, ByVal lly As Double, ByVal urx As Double, ByVal ury As Double) As clsPdfBaseObject
-        Dim arrayObj As clsPdfBaseObject
         Dim childObj As clsPdfBaseObject
 
         Dim objList As New List(Of clsPdfBaseObject)
@@ -132,9 +131,7 @@ Friend Module util
         childObj = CreateNumericObject(ury)
         objList.Add(childObj)
 
-        arrayObj = CreateArrayObject(objList)
-
-        Return arrayObj
+        Return CreateArrayObject(objList)
     End Function
 
     Public Function CreateArrayObject(ByVal objectList As List(Of clsPdfBaseObject)) As clsPdfBaseObject
@@ -155,9 +152,7 @@ Friend Module util
     ''' Created with no data; bytes are added to it afterwards.
     ''' </summary>
     Public Function CreateStreamObject() As clsPdfBaseObject
-        Dim streamObject As clsPdfBaseObject = New clsPdfBaseObject(def.PdfObjectTypes.StreamObject, def.PdfObjectSubTypes.NoSubType)
-
-        Return streamObject
+        Return New clsPdfBaseObject(def.PdfObjectTypes.StreamObject, def.PdfObjectSubTypes.NoSubType)
     End Function
 
     Public Function CreateNameObject(ByVal s As String) As clsPdfBaseObject
