@@ -525,7 +525,7 @@ Public Class ClsPDF
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function isPDFLinearized() As Boolean
-        Dim isLinearized1 As Boolean = False
+        Dim linearized As Boolean = False
 
         _linearizedDictionnary = Nothing
 
@@ -552,7 +552,7 @@ Public Class ClsPDF
                     'on regarde si une clef Linearized existe
                     If dict.ContainsKey(def.PDF_LINEARIZED) Then
                         _linearizedDictionnary = dict
-                        isLinearized1 = True
+                        linearized = True
                         'on sauvegarde la position
                         _linearizedPosition = _pdfReader.Reader.ReaderPosition
                     End If
@@ -560,11 +560,11 @@ Public Class ClsPDF
             End If
 
         Catch ex As Exception
-            isLinearized1 = False
+            linearized = False
             _linearizedDictionnary = Nothing
         End Try
 
-        Return isLinearized1
+        Return linearized
     End Function
 
 #Region "Gestion du Catalogue"
@@ -619,8 +619,8 @@ Public Class ClsPDF
     Private Sub ReadPages(ByVal pagesList As List(Of clsPdfBaseObject), ByRef pageTree As clsPDFPageTree, ByRef pageNumber As Integer)
 
         Dim infoPages As clsPDFPageTree
-        Dim pageDictObj As clsPdfDictionnary
-        Dim pageDict As clsPdfBaseObject
+        Dim pageDictionnary As clsPdfDictionnary
+        Dim pageObject As clsPdfBaseObject
         Dim typeName As clsPdfBaseObject
 
 
@@ -636,16 +636,16 @@ Public Class ClsPDF
                 _visitedPageNodes(nodePosition) = True
 
                 'on lit l'objet correspondant
-                pageDict = GetPdfObjectFromIndirectReferenceObject(p)
+                pageObject = GetPdfObjectFromIndirectReferenceObject(p)
 
                 'on parse les objets enfnats
-                pageDict.ParseChildObjects()
+                pageObject.ParseChildObjects()
 
                 'on recupere le dictionnaire principal
-                pageDictObj = pageDict.Child(0).GetPdfDictionnary
+                pageDictionnary = pageObject.Child(0).GetPdfDictionnary
 
                 'on recupere le type de page (Pages ou Page)
-                typeName = pageDictObj.Item(def.PDF_TYPE)
+                typeName = pageDictionnary.Item(def.PDF_TYPE)
 
                 Select Case typeName.GetString
                     Case def.PDF_PAGES 'c'est une page tree
@@ -656,13 +656,13 @@ Public Class ClsPDF
                         pageTree.AddChild(infoPages)
 
                         'on lit les pages
-                        ReadPages(pageDict, infoPages, pageNumber)
+                        ReadPages(pageObject, infoPages, pageNumber)
 
                     Case def.PDF_PAGE 'c'est une page leaf
                         infoPages = New clsPDFPageTree()
                         pageTree.AddChild(infoPages)
 
-                        infoPages.PageInformationDictionnary = New ClsPdfPageInformation(pageDictObj.HashTable, Me)
+                        infoPages.PageInformationDictionnary = New ClsPdfPageInformation(pageDictionnary.HashTable, Me)
 
                         infoPages.PageInformationDictionnary.ObjectNumber = p.ObjectNumber
                         infoPages.PageInformationDictionnary.GenerationNumber = p.GenerationNumber

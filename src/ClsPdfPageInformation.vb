@@ -1,4 +1,4 @@
-#Region "ClsPage class (read/write page information)"
+#Region "ClsPdfPageInformation class (read/write page information)"
 ''' <summary>
 ''' A page dictionary plus its pending edits. Existing Contents and Annots references are loaded
 ''' lazily, at most once. New images, streams and annotations wait in separate lists until the
@@ -167,35 +167,35 @@ Public Class ClsPdfPageInformation
         ' Resources may come from an ancestor. In either case the result is stored on this page
         ' below.
         If Not buffer Is Nothing Then res = util.GetPdfDictionnaryFromDirectOrIndirectReference(buffer, _pdf)
-        Dim xotype As clsPdfDictionnary
+        Dim xObjects As clsPdfDictionnary
         Dim s As String
         ' Without any Resources dictionary nothing is written, and the added images get no XObject
         ' entry.
         If Not res Is Nothing Then
             buffer = res.Item(def.PDF_XOBJECT)
             If buffer Is Nothing Then
-                xotype = New clsPdfDictionnary
+                xObjects = New clsPdfDictionnary
             Else
-                xotype = util.GetPdfDictionnaryFromDirectOrIndirectReference(buffer, _pdf)
+                xObjects = util.GetPdfDictionnaryFromDirectOrIndirectReference(buffer, _pdf)
             End If
             For Each s In _addedImageNames
                 image = _pdf.GetImage(s)
                 ' Uses the image stream's current object and generation numbers, so that stream
                 ' must be numbered before this runs. Names with no image in the document are
                 ' skipped.
-                If Not image Is Nothing Then xotype.Add(s, util.CreateIndirectReferenceObject(image.Stream.StreamObject.ObjectNumber, image.Stream.StreamObject.GenerationNumber), True)
+                If Not image Is Nothing Then xObjects.Add(s, util.CreateIndirectReferenceObject(image.Stream.StreamObject.ObjectNumber, image.Stream.StreamObject.GenerationNumber), True)
             Next
             'add procset
-            Dim ressource As New List(Of clsPdfBaseObject)
+            Dim procSet As New List(Of clsPdfBaseObject)
             buffer = util.CreateNameObject(def.PDF_PDF)
-            ressource.Add(buffer)
+            procSet.Add(buffer)
             buffer = util.CreateNameObject(def.PDF_IMAGEC)
-            ressource.Add(buffer)
+            procSet.Add(buffer)
             buffer = util.CreateNameObject(def.PDF_TEXT)
-            ressource.Add(buffer)
+            procSet.Add(buffer)
             ' ProcSet is set to PDF, ImageC and Text, whatever it held before.
-            res.Add(def.PDF_PROCSET, util.CreateArrayObject(ressource), True)
-            res.Add(def.PDF_XOBJECT, util.CreateDictionnaryObject(xotype), True)
+            res.Add(def.PDF_PROCSET, util.CreateArrayObject(procSet), True)
+            res.Add(def.PDF_XOBJECT, util.CreateDictionnaryObject(xObjects), True)
             Me.Add(def.PDF_RESOURCES, util.CreateDictionnaryObject(res), True)
         End If
     End Sub
