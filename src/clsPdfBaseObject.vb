@@ -474,7 +474,7 @@ Friend Class clsPdfBaseObject
             s = s & "\"
             i += 1
             Exit For
-          ElseIf j = str.Length OrElse sNum.Length = 3 OrElse Not Char.IsNumber(str.Chars(j)) Then
+          ElseIf j = str.Length OrElse sNum.Length = 3 OrElse str.Chars(j) < "0"c OrElse str.Chars(j) > "7"c Then
             If sNum.Length > 0 And sNum.Length <= 3 Then
               num = Convert.ToInt32(sNum, 8)
               s = s & Convert.ToChar(num)
@@ -494,8 +494,7 @@ Friend Class clsPdfBaseObject
               i = j
               Exit For
             Else
-              ' A backslash before any other character is kept.
-              s = s & str.Chars(i)
+              ' A backslash before any other character is dropped, as PDF asks.
               Exit For
             End If
           Else

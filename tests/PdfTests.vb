@@ -59,10 +59,11 @@ Public Class PdfTests
 
         ' Escapes, and an unclosed dictionary whose last key has no value.
         info = New ClsPDF(Build("/Root 1 0 R /Info 4 0 R", Catalog, OnePageTree, OnePage,
-            "<< /Title (C:\\new\\file) /Author (Zo\351) /Subject (\3511) /Keywords")).DocumentInformation
+            "<< /Title (C:\\new\\file) /Author (Zo\351) /Subject (\3511) /Creator (\8\q) /Keywords")).DocumentInformation
         Assert.Equal("C:\new\file", info.Title)
         Assert.Equal("Zoé", info.Author)
         Assert.Equal("é1", info.Subject)
+        Assert.Equal("8q", info.Creator)
         Assert.Equal("", info.Keywords)
     End Sub
 
