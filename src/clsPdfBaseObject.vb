@@ -294,35 +294,38 @@ Friend Class clsPdfBaseObject
 
   ''' <summary>
   ''' Stored values lack their delimiters, so they are added again here. A reference is written as
-  ''' "&lt;number&gt; 0 R", so its generation is always 0. An object with no value adds nothing.
+  ''' "&lt;number&gt; &lt;generation&gt; R", and a boolean as true or false.
   ''' </summary>
   Public Sub AddValue(ByVal obj As clsPdfBaseObject)
     Dim b As Byte
 
-    If Not IsNothing(obj.Value) Then
-      If obj.Type = def.PdfObjectTypes.DictionaryObject Then
-        AddValue("<<")
-      ElseIf obj.Type = def.PdfObjectTypes.NameObject Then
-        AddValue("/")
-      ElseIf obj.Type = def.PdfObjectTypes.ArrayObject Then
-        AddValue("[")
-      ElseIf obj.Type = def.PdfObjectTypes.StringObject Then
-        AddValue(If(obj.SubType = def.PdfObjectSubTypes.HexadecimalStringObject, "<", "("))
-      End If
+    If obj.Type = def.PdfObjectTypes.DictionaryObject Then
+      AddValue("<<")
+    ElseIf obj.Type = def.PdfObjectTypes.NameObject Then
+      AddValue("/")
+    ElseIf obj.Type = def.PdfObjectTypes.ArrayObject Then
+      AddValue("[")
+    ElseIf obj.Type = def.PdfObjectTypes.StringObject Then
+      AddValue(If(obj.SubType = def.PdfObjectSubTypes.HexadecimalStringObject, "<", "("))
+    ElseIf obj.Type = def.PdfObjectTypes.BooleanObject Then
+      AddValue(If(obj.SubType = def.PdfObjectSubTypes.TrueObject, def.PDF_TRUE, def.PDF_FALSE))
+    End If
 
+    ' Empty strings, arrays and dictionaries have no value, only their delimiters.
+    If Not IsNothing(obj.Value) Then
       For Each b In obj.Value
         AddValue(b)
       Next
+    End If
 
-      If obj.Type = def.PdfObjectTypes.IndirectReferenceObject Then
-        AddValue(" 0 R")
-      ElseIf obj.Type = def.PdfObjectTypes.DictionaryObject Then
-        AddValue(">>")
-      ElseIf obj.Type = def.PdfObjectTypes.ArrayObject Then
-        AddValue("]")
-      ElseIf obj.Type = def.PdfObjectTypes.StringObject Then
-        AddValue(If(obj.SubType = def.PdfObjectSubTypes.HexadecimalStringObject, ">", ")"))
-      End If
+    If obj.Type = def.PdfObjectTypes.IndirectReferenceObject Then
+      AddValue(" " & obj.GenerationNumber & " R")
+    ElseIf obj.Type = def.PdfObjectTypes.DictionaryObject Then
+      AddValue(">>")
+    ElseIf obj.Type = def.PdfObjectTypes.ArrayObject Then
+      AddValue("]")
+    ElseIf obj.Type = def.PdfObjectTypes.StringObject Then
+      AddValue(If(obj.SubType = def.PdfObjectSubTypes.HexadecimalStringObject, ">", ")"))
     End If
   End Sub
 

@@ -182,6 +182,10 @@ Public Class PdfTests
         Assert.True(resources.Item("XObject").GetPdfDictionnary.ContainsKey(image.Name))
         Assert.Equal("Main", resources.GetString("Name"))
         Assert.Equal("A", resources.GetString("Tag"))
+        Assert.Equal(PdfObjectTypes.StringObject, resources.Item("Note").Type)
+        Assert.Equal(PdfObjectTypes.DictionaryObject, resources.Item("Shading").Type)
+        Assert.Equal(2L, resources.Item("Pattern").GenerationNumber)
+        Assert.Equal(PdfObjectSubTypes.TrueObject, resources.Item("Flag").SubType)
         Dim contents = pdf(1).Item("Contents").GetArray
         Assert.Equal(2, contents.Count)
         Assert.Equal(6L, contents(0).ObjectNumber)

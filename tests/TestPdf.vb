@@ -41,7 +41,7 @@ Friend Module TestPdf
             Catalog,
             "<< /Type /Pages /Kids [3 0 R 5 0 R] /Count 2 /MediaBox [0 0 612 792] /Rotate 90 >>",
             "<< /Type /Pages /Parent 2 0 R /Kids [4 0 R] /Count 1 >>",
-            "<< /Type /Page /Parent 3 0 R /Contents 6 0 R /Resources << /ProcSet [/PDF] /Name (Main) /Tag <41> >> /Annots [8 0 R] >>",
+            "<< /Type /Page /Parent 3 0 R /Contents 6 0 R /Resources << /ProcSet [/PDF] /Name (Main) /Tag <41> /Note () /Shading << >> /Pattern 9 2 R /Flag true >> /Annots [8 0 R] >>",
             "<< /Type /Page /Parent 2 0 R /Rotate 180 /UserUnit 2 /MediaBox [0 0 300 400] >>",
             "<< /Length 9 >>" & vbLf & "stream" & vbLf & "q 0 0 m Q" & vbLf & "endstream",
             "<< /Title (Report \(draft\)) /Author (Ann) /Subject (Tests) /Keywords (pdf vb) /Creator (Writer) /Producer (Maker) /CreationDate (D:20200102030405) >>",
