@@ -5,15 +5,23 @@ Imports System.Text.RegularExpressions
 Imports Xunit
 
 Public Class PdfTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each path In TempFiles
+            File.Delete(path)
+        Next
+        TempFiles.Clear()
+    End Sub
 
     Private Shared Function Saved(pdf As ClsPDF) As String
-        Dim path = IO.Path.GetTempFileName()
+        Dim path = TempFile()
         pdf.Save(path)
         Return path
     End Function
 
     Private Shared Function SavedBitmap(format As ImageFormat) As String
-        Dim path = IO.Path.GetTempFileName()
+        Dim path = TempFile()
         Using bitmap As New Bitmap(200, 100)
             bitmap.Save(path, format)
         End Using
@@ -32,7 +40,7 @@ Public Class PdfTests
         Assert.False(pdf.IsLinearized)
         Assert.False(pdf.IsEncrypt)
 
-        Dim text = IO.Path.GetTempFileName()
+        Dim text = TempFile()
         File.WriteAllText(text, "just some text")
         Assert.Equal("The file is not a PDF", Fails(Sub() pdf = New ClsPDF(text)))
     End Sub
@@ -219,7 +227,7 @@ Public Class PdfTests
         Assert.True(pdf.EncryptionInformation.UserRight(UserAccess.CanPrint))
         Assert.False(pdf.EncryptionInformation.UserRight(UserAccess.CanModifyContent))
 
-        Dim target = IO.Path.GetTempFileName()
+        Dim target = TempFile()
         File.Delete(target)
         Assert.Equal("Error while saving the PDF file", Fails(Sub() pdf.Save(target)))
         Assert.False(File.Exists(target))

@@ -12,6 +12,17 @@ Friend Module TestPdf
     Friend Const OnePage As String = "<< /Type /Page /Parent 2 0 R >>"
 
     ''' <summary>
+    ''' Every file made by TempFile, which PdfTests.Dispose deletes after each test.
+    ''' </summary>
+    Friend ReadOnly TempFiles As New List(Of String)
+
+    Friend Function TempFile() As String
+        Dim path = IO.Path.GetTempFileName()
+        TempFiles.Add(path)
+        Return path
+    End Function
+
+    ''' <summary>
     ''' objects(i) becomes object i + 1; trailer holds the trailer entries other than /Size.
     ''' </summary>
     Friend Function Build(trailer As String, ParamArray objects As String()) As String
@@ -27,7 +38,7 @@ Friend Module TestPdf
             sb.Append($"{offset:D10} 00000 n {vbLf}")
         Next
         sb.Append($"trailer{vbLf}<< /Size {objects.Length + 1} {trailer} >>{vbLf}startxref{vbLf}{xref}{vbLf}%%EOF{vbLf}")
-        Dim path = IO.Path.GetTempFileName()
+        Dim path = TempFile()
         File.WriteAllText(path, sb.ToString(), Latin1)
         Return path
     End Function
