@@ -485,7 +485,9 @@ Friend Class clsPdfBaseObject
               ' there.
               i = j - 1
               Exit For
-            ElseIf j < str.Length AndAlso "nrtbf()".IndexOf(str.Chars(j)) >= 0 Then
+            ElseIf j < str.Length Then
+              ' A named escape gives its control character. Before any other character, as in
+              ' "\(" or "\q", the backslash is dropped, as PDF asks.
               Select Case str.Chars(j)
                 Case "n"c : s = s & ControlChars.Lf
                 Case "r"c : s = s & ControlChars.Cr
@@ -497,7 +499,7 @@ Friend Class clsPdfBaseObject
               i = j
               Exit For
             Else
-              ' A backslash before any other character is dropped, as PDF asks.
+              ' A backslash that ends the string is dropped.
               Exit For
             End If
           Else
